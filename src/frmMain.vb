@@ -44,7 +44,7 @@ Public Class frmMain
         Dim DownLoad_File_Size As Long = 0
         ErrStr = ""
         LabelMemoText = "正在下载" & System.IO.Path.GetFileName(Filename)
-        Label_Message.BeginInvoke(New EventHandler(AddressOf SetMessageText), LabelMemoText)
+        Label_Message.BeginInvoke(New EventHandler(AddressOf SetMessageText), LabelMemoText, EventArgs.Empty)
         Try
             Dim stream As System.IO.Stream
             response = CType(request.GetResponse(), System.Net.HttpWebResponse)
@@ -80,8 +80,8 @@ Public Class frmMain
                         If SpeedText <> "" Then
                             LabelMemoText = LabelMemoText & " 下载速度：" & SpeedText
                         End If
-                        StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText)
-                        ProgressBar1.BeginInvoke(New EventHandler(AddressOf ProgressBar), FormatNumber(TotalDownLoad / DownLoad_File_Size * 100, 0))
+                        StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText, EventArgs.Empty)
+                        ProgressBar1.BeginInvoke(New EventHandler(AddressOf ProgressBar), FormatNumber(TotalDownLoad / DownLoad_File_Size * 100, 0), EventArgs.Empty)
                     Else
                         Exit While
                     End If
@@ -98,11 +98,11 @@ Public Class frmMain
         End Try
         If DownLoad_File_Success Then
             LabelMemoText = System.IO.Path.GetFileName(Filename) & "下载完成"
-            StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText)
-            Label_Message.BeginInvoke(New EventHandler(AddressOf SetMessageText), LabelMemoText)
+            StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText, EventArgs.Empty)
+            Label_Message.BeginInvoke(New EventHandler(AddressOf SetMessageText), LabelMemoText, EventArgs.Empty)
         Else
             LabelMemoText = System.IO.Path.GetFileName(Filename) & "下载失败"
-            StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText)
+            StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText, EventArgs.Empty)
         End If
         Return DownLoad_File_Success
     End Function
@@ -112,7 +112,7 @@ Public Class frmMain
     Public Sub UpdateSoft()
         Dim UpdateFileSavePath As String
         Dim DownLoad_File_Success As Boolean
-        Button1.BeginInvoke(New EventHandler(AddressOf Set_Button1_Disable), "")
+        Button1.BeginInvoke(New EventHandler(AddressOf Set_Button1_Disable), "", EventArgs.Empty)
         Dim DownLoadFullUrl As String = ""
         UpdateFileSavePath = System.Windows.Forms.Application.StartupPath & "\Update\"
         Dim DownLoadFileName As String = ""
@@ -128,7 +128,7 @@ Public Class frmMain
                 Not IsPathInFolder(System.Windows.Forms.Application.StartupPath, System.Windows.Forms.Application.StartupPath & "\" & AUpDateFile(1)) Then
                 DownLoad_File_Success = False
                 LabelMemoText = "下载更新失败，请稍后再试！"
-                StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText)
+                StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText, EventArgs.Empty)
                 Exit For
             End If
             If System.IO.File.Exists(DownLoadFileName) Then
@@ -139,14 +139,14 @@ Public Class frmMain
 
             If Not DownLoad_File_Success Then
                 LabelMemoText = "下载更新失败，请稍后再试！"
-                StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText)
+                StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText, EventArgs.Empty)
                 Exit For
             End If
         Next
         If DownLoad_File_Success Then
 
             LabelMemoText = "正在更新文件..."
-            StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText)
+            StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText, EventArgs.Empty)
             For i As Integer = 1 To UBound(UpdateList)
                 Dim AUpDateFile() As String = Split(UpdateList(i), ",")
                 Dim FilePath As String = System.Windows.Forms.Application.StartupPath & "\" & AUpDateFile(1)
@@ -175,10 +175,10 @@ Public Class frmMain
                 End Try
             Next
             LabelMemoText = "更新完成！"
-            StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText)
+            StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText, EventArgs.Empty)
             AssemblyVersion = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.StartupPath & "\mp3download.exe").FileVersion
-            Label_AssemblyVersion.BeginInvoke(New EventHandler(AddressOf SetLabel_AssemblyVersionText), AssemblyVersion)
-            Button1.BeginInvoke(New EventHandler(AddressOf Set_Button1_Enable), "")
+            Label_AssemblyVersion.BeginInvoke(New EventHandler(AddressOf SetLabel_AssemblyVersionText), AssemblyVersion, EventArgs.Empty)
+            Button1.BeginInvoke(New EventHandler(AddressOf Set_Button1_Enable), "", EventArgs.Empty)
         End If
 
     End Sub
