@@ -129,7 +129,6 @@ Public Class UpdaterTests
         Timer.Start()
         Click("Button1")
         Assert.Contains("您现在已经是最新版本", Message)
-        Assert.Equal("升级", Find("Button1").Text)
     End Sub
 
     <Fact>

@@ -11,8 +11,10 @@ Module Program
         While True
             Dim context As System.Net.HttpListenerContext = listener.GetContext()
             Dim Path As String = context.Request.Url.AbsolutePath
+            Dim UpdateFolder As String = System.IO.Path.Combine(Folder, "Update")
+            Dim Name As String = Uri.UnescapeDataString(Mid(Path, Len("/mybaidu/Update/") + 1))
             Dim UpdateFiles As New List(Of String)
-            For Each FileName As String In System.IO.Directory.GetFiles(System.IO.Path.Combine(Folder, "Update"))
+            For Each FileName As String In System.IO.Directory.GetFiles(UpdateFolder)
                 UpdateFiles.Add(System.IO.Path.GetFileName(FileName))
             Next
             Dim Body() As Byte = Nothing
@@ -20,13 +22,13 @@ Module Program
                 Body = System.IO.File.ReadAllBytes(System.IO.Path.Combine(Folder, "Update.txt"))
             ElseIf Path = "/mybaidu/Update.asp" Then
                 Dim Lines As New List(Of String)
-                Lines.Add(System.Diagnostics.FileVersionInfo.GetVersionInfo(System.IO.Path.Combine(Folder, "Update", "mp3download.exe")).FileVersion)
-                For Each Name As String In UpdateFiles
-                    Lines.Add(Name & "," & Name)
+                Lines.Add(System.Diagnostics.FileVersionInfo.GetVersionInfo(System.IO.Path.Combine(UpdateFolder, "mp3download.exe")).FileVersion)
+                For Each UpdateFile As String In UpdateFiles
+                    Lines.Add(UpdateFile & "," & UpdateFile)
                 Next
                 Body = System.Text.Encoding.UTF8.GetBytes(String.Join(vbCrLf, Lines))
-            ElseIf Path.StartsWith("/mybaidu/Update/") AndAlso UpdateFiles.Contains(Uri.UnescapeDataString(Path.Substring(16))) Then
-                Body = System.IO.File.ReadAllBytes(System.IO.Path.Combine(Folder, "Update", Uri.UnescapeDataString(Path.Substring(16))))
+            ElseIf Path.StartsWith("/mybaidu/Update/") AndAlso UpdateFiles.Contains(Name) Then
+                Body = System.IO.File.ReadAllBytes(System.IO.Path.Combine(UpdateFolder, Name))
             Else
                 context.Response.StatusCode = 404
             End If
