@@ -5,13 +5,13 @@
 Module Program
     Sub Main(ByVal args() As String)
         Dim Folder As String = System.IO.Path.GetFullPath(args(0))
+        Dim UpdateFolder As String = System.IO.Path.Combine(Folder, "Update")
         Dim listener As New System.Net.HttpListener
         listener.Prefixes.Add("http://*:" & args(1) & "/")
         listener.Start()
         While True
             Dim context As System.Net.HttpListenerContext = listener.GetContext()
             Dim Path As String = context.Request.Url.AbsolutePath
-            Dim UpdateFolder As String = System.IO.Path.Combine(Folder, "Update")
             Dim Name As String = Uri.UnescapeDataString(Mid(Path, Len("/mybaidu/Update/") + 1))
             Dim UpdateFiles As New List(Of String)
             For Each FileName As String In System.IO.Directory.GetFiles(UpdateFolder)
