@@ -24,6 +24,9 @@ Public Class frmMain
     Private Sub Set_Button1_Disable(ByVal sender As Object, ByVal e As EventArgs)
         Button1.Enabled = False
     End Sub
+    Private Sub Set_Button1_Retry(ByVal sender As Object, ByVal e As EventArgs)
+        Button1.Enabled = True
+    End Sub
     Private Function IsPathInFolder(ByVal baseFolder As String, ByVal filePath As String) As Boolean
         Try
             Dim basePath As String = System.IO.Path.GetFullPath(baseFolder).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
@@ -45,10 +48,11 @@ Public Class frmMain
         ErrStr = ""
         LabelMemoText = "正在下载" & System.IO.Path.GetFileName(Filename)
         Label_Message.BeginInvoke(New EventHandler(AddressOf SetMessageText), LabelMemoText, EventArgs.Empty)
+        Dim fso As System.IO.FileStream = Nothing
         Try
             Dim stream As System.IO.Stream
             response = CType(request.GetResponse(), System.Net.HttpWebResponse)
-            Dim fso As New System.IO.FileStream(Filename, System.IO.FileMode.OpenOrCreate, System.IO.FileAccess.ReadWrite, System.IO.FileShare.ReadWrite)
+            fso = New System.IO.FileStream(Filename, System.IO.FileMode.OpenOrCreate, System.IO.FileAccess.ReadWrite, System.IO.FileShare.ReadWrite)
             DownLoad_File_Size = response.ContentLength
             If DownLoad_File_Size > 0 Then
                 Dim bArr(1023) As Byte
@@ -90,11 +94,13 @@ Public Class frmMain
                 ErrStr = "服务器无法访问，请稍后再试！"
                 DownLoad_File_Success = False
             End If
-            fso.Close()
         Catch ex As Exception
             ErrStr = ex.ToString
             ErrStr = "服务器无法访问，请稍后再试！"
             DownLoad_File_Success = False
+        Finally
+            If fso IsNot Nothing Then fso.Close()
+            If response IsNot Nothing Then response.Close()
         End Try
         If DownLoad_File_Success Then
             LabelMemoText = System.IO.Path.GetFileName(Filename) & "下载完成"
@@ -158,11 +164,12 @@ Public Class frmMain
                 Catch ex As Exception
                     If System.IO.File.Exists(FilePath_newUp) Then
                         Dim ii As Integer = 1
+                        Dim OldPath As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(FilePath), Replace(System.IO.Path.GetFileName(FilePath), ".", "_"))
                         While (True)
-                            If System.IO.File.Exists(Replace(FilePath, ".", "_") & ".old" & CType(ii, String)) Then
+                            If System.IO.File.Exists(OldPath & ".old" & CType(ii, String)) Then
                                 ii = ii + 1
                             Else
-                                System.IO.File.Move(FilePath, Replace(FilePath, ".", "_") & ".old" & CType(ii, String))
+                                System.IO.File.Move(FilePath, OldPath & ".old" & CType(ii, String))
                                 Exit While
                             End If
                         End While
@@ -179,6 +186,8 @@ Public Class frmMain
             AssemblyVersion = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.StartupPath & "\mp3download.exe").FileVersion
             Label_AssemblyVersion.BeginInvoke(New EventHandler(AddressOf SetLabel_AssemblyVersionText), AssemblyVersion, EventArgs.Empty)
             Button1.BeginInvoke(New EventHandler(AddressOf Set_Button1_Enable), "", EventArgs.Empty)
+        Else
+            Button1.BeginInvoke(New EventHandler(AddressOf Set_Button1_Retry), "", EventArgs.Empty)
         End If
 
     End Sub
@@ -208,7 +217,7 @@ Public Class frmMain
             hp.strRefUrl = Cookie_DefindValue
             strHtml = hp.Proc
             If strHtml <> "" Then
-                UpdateList = Split(strHtml, vbCrLf)
+                UpdateList = Split(strHtml.TrimEnd(ControlChars.Cr, ControlChars.Lf), vbCrLf)
                 NewVersion = UpdateList(0)
                 Label_NewVersion.Text = NewVersion
             End If
@@ -229,6 +238,8 @@ Public Class frmMain
                 t = New System.Threading.Thread(AddressOf UpdateSoft)
                 t.Start()
 
+            ElseIf NewVersion = "" Then
+                MsgBox("服务器无法访问，请稍后再试！")
             Else
                 MsgBox("您现在已经是最新版本，无需更新！")
             End If

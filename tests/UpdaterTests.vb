@@ -8,6 +8,7 @@ Public Class Site
         Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:8181")
         Dim Info As New ProcessStartInfo("mono", """" & IO.Path.Combine(Application.StartupPath, "UpdateServer.exe") & """ """ & IO.Path.Combine(Application.StartupPath, "site") & """ 8181")
         Info.UseShellExecute = False
+        Info.RedirectStandardOutput = True ' so a runner that crashes ends the run, not held open by the server
         Info.EnvironmentVariables.Remove("MONO_IOMAP") ' the site serves names as they are
         Server = Process.Start(Info)
         For i As Integer = 1 To 100
@@ -51,6 +52,12 @@ Public Class UpdaterTests
     Sub Start()
         Window = New frmMain
         Window.Show()
+        ' Mono's X11 queue mixes up posted messages when it grows while wrapped round: grown here
+        ' first, it keeps the download's BeginInvoke calls in order.
+        For i As Integer = 1 To 1000
+            Window.BeginInvoke(New MethodInvoker(Sub() Return))
+        Next
+        Application.DoEvents()
     End Sub
 
     Function Find(ByVal Name As String) As Control

@@ -1,7 +1,7 @@
 ' Stand-in for the update site http://www.mp3update.example/mybaidu/, which can't be reached here.
 ' Usage: mono UpdateServer.exe FOLDER PORT; softupdate reaches it through http_proxy=http://127.0.0.1:PORT.
 ' FOLDER/Update.txt is the release notes; FOLDER/Update holds the files of the newest version,
-' whose number is the FileVersion of FOLDER/Update/mp3download.exe.
+' whose number is the FileVersion of FOLDER/Update/mp3download.exe. Update.asp ends each line with CRLF.
 Module Program
     Sub Main(ByVal args() As String)
         Dim Folder As String = System.IO.Path.GetFullPath(args(0))
@@ -26,7 +26,7 @@ Module Program
                 For Each UpdateFile As String In UpdateFiles
                     Lines.Add(UpdateFile & "," & UpdateFile)
                 Next
-                Body = System.Text.Encoding.UTF8.GetBytes(String.Join(vbCrLf, Lines))
+                Body = System.Text.Encoding.UTF8.GetBytes(String.Join(vbCrLf, Lines) & vbCrLf)
             ElseIf Path.StartsWith("/mybaidu/Update/") AndAlso UpdateFiles.Contains(Name) Then
                 Body = System.IO.File.ReadAllBytes(System.IO.Path.Combine(UpdateFolder, Name))
             Else
