@@ -197,24 +197,24 @@ Public Class frmMain
         AssemblyVersion = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.StartupPath & "\mp3download.exe").FileVersion
         Label_AssemblyVersion.Text = AssemblyVersion
         Dim hp As HttpProc
-        Dim Cookie_DefindValue As String = ""
+        Dim RequestUrl As String = ""
 
         Dim strHtml As String = ""
         Try
-            Cookie_DefindValue = "http://www.mp3update.example/mybaidu/Update_txt.asp?SoftVerson=" & AssemblyVersion
-            hp = New HttpProc(Cookie_DefindValue)
+            RequestUrl = "http://www.mp3update.example/mybaidu/Update_txt.asp?SoftVerson=" & AssemblyVersion
+            hp = New HttpProc(RequestUrl)
             hp.encoding = System.Text.Encoding.Default
-            hp.strRefUrl = Cookie_DefindValue
+            hp.strRefUrl = RequestUrl
             strHtml = hp.Proc
             TB_UpdateTxt.Text = strHtml
         Catch ex As Exception
         End Try
 
         Try
-            Cookie_DefindValue = "http://www.mp3update.example/mybaidu/Update.asp?SoftVerson=" & AssemblyVersion
-            hp = New HttpProc(Cookie_DefindValue)
+            RequestUrl = "http://www.mp3update.example/mybaidu/Update.asp?SoftVerson=" & AssemblyVersion
+            hp = New HttpProc(RequestUrl)
             hp.encoding = System.Text.Encoding.UTF8
-            hp.strRefUrl = Cookie_DefindValue
+            hp.strRefUrl = RequestUrl
             strHtml = hp.Proc
             If strHtml <> "" Then
                 UpdateList = Split(strHtml.TrimEnd(ControlChars.Cr, ControlChars.Lf), vbCrLf)
