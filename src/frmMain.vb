@@ -14,7 +14,7 @@ Public Class frmMain
     Private Sub SetMessageText(ByVal sender As Object, ByVal e As EventArgs)
         Label_Message.Text = sender.ToString
     End Sub
-    Private Sub ProgressBar(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub SetProgressBarValue(ByVal sender As Object, ByVal e As EventArgs)
         ProgressBar1.Value = CInt(sender.ToString)
     End Sub
     Private Sub Set_Button1_Enable(ByVal sender As Object, ByVal e As EventArgs)
@@ -85,7 +85,7 @@ Public Class frmMain
                             LabelMemoText = LabelMemoText & " 下载速度：" & SpeedText
                         End If
                         StatusStrip1.BeginInvoke(New EventHandler(AddressOf SetStatusText), LabelMemoText, EventArgs.Empty)
-                        ProgressBar1.BeginInvoke(New EventHandler(AddressOf ProgressBar), FormatNumber(TotalDownLoad / DownLoad_File_Size * 100, 0), EventArgs.Empty)
+                        ProgressBar1.BeginInvoke(New EventHandler(AddressOf SetProgressBarValue), FormatNumber(TotalDownLoad / DownLoad_File_Size * 100, 0), EventArgs.Empty)
                     Else
                         Exit While
                     End If
