@@ -62,9 +62,7 @@ Public Class frmMain
                     size = stream.Read(bArr, 0, bArr.Length)
                     If size > 0 Then
                         TotalDownLoad = TotalDownLoad + size
-                        Dim _Time As DateTime = Now
-                        Dim _SpendTime As TimeSpan = _Time.Subtract(PreviousTime)
-                        If _SpendTime.TotalSeconds > 30 Then
+                        If Now.Subtract(PreviousTime).TotalSeconds > 30 Then
                             DownLoadSpeed = CType(TotalDownLoad / Now.Subtract(PreviousTime).TotalSeconds, Long)
                             If DownLoadSpeed < 1024 Then
                                 DownLoad_File_Success = False
@@ -80,7 +78,7 @@ Public Class frmMain
                             Speed = CType(TotalDownLoad / seconds / 1024, Decimal)
                             SpeedText = FormatNumber(Speed, 2) & "K/秒"
                         End If
-                        LabelMemoText = CType(TotalDownLoad, String) & "/" & CType(DownLoad_File_Size, String) & "字节(" & FormatNumber(DownLoad_File_Size / 1024 / 1024, 2) & "M)"
+                        LabelMemoText = TotalDownLoad & "/" & DownLoad_File_Size & "字节(" & FormatNumber(DownLoad_File_Size / 1024 / 1024, 2) & "M)"
                         If SpeedText <> "" Then
                             LabelMemoText = LabelMemoText & " 下载速度：" & SpeedText
                         End If
@@ -166,10 +164,10 @@ Public Class frmMain
                         Dim ii As Integer = 1
                         Dim OldPath As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(FilePath), Replace(System.IO.Path.GetFileName(FilePath), ".", "_"))
                         While (True)
-                            If System.IO.File.Exists(OldPath & ".old" & CType(ii, String)) Then
+                            If System.IO.File.Exists(OldPath & ".old" & ii) Then
                                 ii = ii + 1
                             Else
-                                System.IO.File.Move(FilePath, OldPath & ".old" & CType(ii, String))
+                                System.IO.File.Move(FilePath, OldPath & ".old" & ii)
                                 Exit While
                             End If
                         End While
